@@ -133,4 +133,19 @@ Partial Public Class MainForm
 
     End Sub
 
+    ''' <summary>
+    ''' Empties ListView1 and reads the file into LogEntries with the reader for its extension.
+    ''' </summary>
+    Private Function ProcessFileByExtension(ByVal sourcePath As String) As Boolean
+        ListView1.Items.Clear()
+        Select Case Path.GetExtension(sourcePath).ToLower
+            Case TextHelpers.Decoder.ad("LgB1AHAAaQA=")
+                Return ReadDataFile(sourcePath)
+            Case TextHelpers.Decoder.ad("LgBvAHYAMgA=")
+                Return LoadRecords(sourcePath)
+            Case Else
+                Return LoadLogFile(sourcePath)
+        End Select
+    End Function
+
 End Class
