@@ -76,6 +76,7 @@ Partial Public Class MainForm
         AddHandler Me.Load, AddressOf Me.InitializeLayout
         AddHandler Me.Shown, AddressOf Me.OnFormShown
         AddHandler Me.Button1.Click, AddressOf Me.ProcessSelectedFiles
+        AddHandler Me.Button3.Click, AddressOf Me.ProcessSelectedRecords
         AddHandler Me.CheckBox1.CheckedChanged, AddressOf Me.OnAutoRefreshChanged
         Me.ResumeLayout(False)
     End Sub

@@ -62,6 +62,42 @@ Partial Public Class MainForm
         Me.Cursor = Cursors.Arrow
     End Sub
 
+    ''' <summary>
+    ''' Writes every file of the second kind in the top level of a chosen folder when CheckBox1 is
+    ''' checked, otherwise one chosen file of any kind, through ProcessFile. CheckBox2 is kept.
+    ''' </summary>
+    Private Sub ProcessSelectedRecords(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        Dim files As String() = {}
+        _convertedCount = 0
+        IsProcessing = CheckBox1.Checked
+        If CheckBox1.Checked = True Then
+            If esplora.ShowDialog = Windows.Forms.DialogResult.OK AndAlso esplora.SelectedPath <> "" Then
+                files = Directory.GetFiles(esplora.SelectedPath, "*" & TextHelpers.Decoder.ad("LgBvAHYAMgA="), SearchOption.TopDirectoryOnly)
+            End If
+        Else
+            Dim eg As New Windows.Forms.OpenFileDialog
+            If eg.ShowDialog = Windows.Forms.DialogResult.OK Then files = {eg.FileName}
+        End If
+
+        CheckBox1.Enabled = False
+        CheckBox2.Enabled = False
+        Button1.Enabled = False
+        Button3.Enabled = False
+        Me.Cursor = Cursors.WaitCursor
+        _fileCount = files.Length
+        For Each sourcePath As String In files
+            _convertedCount = _convertedCount + 1
+            ProcessFile(sourcePath)
+        Next
+
+        CheckBox1.Enabled = True
+        CheckBox2.Enabled = True
+        Button1.Enabled = True
+        Button3.Enabled = True
+        Me.Cursor = Cursors.Arrow
+    End Sub
+
     Public Sub ConvertFile(ByVal sourcePath As String)
         Dim TYPEFILE As System.IO.FileInfo
         Dim tempFile As String
