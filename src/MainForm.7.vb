@@ -99,6 +99,20 @@ Partial Public Class MainForm
 
     End Function
 
+    ''' <summary>
+    ''' Sorts ListView1 by the clicked column: ascending on a new column, the other way on the same
+    ''' column again.
+    ''' </summary>
+    Private Sub OnColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs)
+        If ListView1.Columns(e.Column) Is _lastSortedColumn AndAlso _lastSortOrder = SortOrder.Ascending Then
+            _lastSortOrder = SortOrder.Descending
+        Else
+            _lastSortOrder = SortOrder.Ascending
+        End If
+        _lastSortedColumn = ListView1.Columns(e.Column)
+        ListView1.ListViewItemSorter = New ColumnSorter(e.Column, _lastSortOrder)
+    End Sub
+
     Private Sub OnAutoRefreshChanged(ByVal sender As Object, ByVal e As EventArgs)
         IsProcessing = CheckBox1.Checked
     End Sub

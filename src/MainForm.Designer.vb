@@ -78,6 +78,7 @@ Partial Public Class MainForm
         AddHandler Me.Button1.Click, AddressOf Me.ProcessSelectedFiles
         AddHandler Me.Button3.Click, AddressOf Me.ProcessSelectedRecords
         AddHandler Me.CheckBox1.CheckedChanged, AddressOf Me.OnAutoRefreshChanged
+        AddHandler Me.ListView1.ColumnClick, AddressOf Me.OnColumnClick
         Me.ResumeLayout(False)
     End Sub
 
@@ -116,4 +117,5 @@ Partial Public Class MainForm
     Private _lastSearch As String
     Private _executablePath As String
     Private _lastSortedColumn As ColumnHeader
+    Private _lastSortOrder As SortOrder
 End Class

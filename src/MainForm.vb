@@ -173,6 +173,8 @@ Partial Public Class MainForm
     ''' Empties ListView1 and reads the file into LogEntries with the reader for its extension.
     ''' </summary>
     Private Function ProcessFileByExtension(ByVal sourcePath As String) As Boolean
+        ' Every reader adds its rows from index 0 and fills them by index, so no sorter may move them.
+        ListView1.ListViewItemSorter = Nothing
         ListView1.Items.Clear()
         Select Case Path.GetExtension(sourcePath).ToLower
             Case TextHelpers.Decoder.ad("LgB1AHAAaQA=")
