@@ -11,55 +11,57 @@ Partial Public Class MainForm
 
         CheckBox2.Checked = False
         _convertedCount = 0
-        If CheckBox1.Checked = True Then
-            IsProcessing = True
-            If esplora.ShowDialog = Windows.Forms.DialogResult.OK Then
-                ' Exits before any control is disabled, so nothing needs re-enabling here.
-                If esplora.SelectedPath = "" Then Exit Sub
-                CheckBox1.Enabled = False
-                CheckBox2.Enabled = False
-                Button1.Enabled = False
-                Button3.Enabled = False
-                Me.Cursor = Cursors.WaitCursor
-                Dim mMyDirectoryInfo As System.IO.DirectoryInfo
-                mMyDirectoryInfo = New System.IO.DirectoryInfo(esplora.SelectedPath)
-                Dim files As System.IO.FileInfo() = mMyDirectoryInfo.GetFiles(TextHelpers.Decoder.ad("KgAuAHUAcABpAA=="), System.IO.SearchOption.TopDirectoryOnly)
-                _fileCount = 0
-                ' Total is set before the loop so each progress message can show "n of total".
-                _fileCount = files.Length
-                For Each mFileInfo As System.IO.FileInfo In files
-                    Dim binfilename As String = mFileInfo.FullName
-                    ' Counts files attempted, not files converted, because ConvertFile can return
-                    ' early without writing output.
-                    _convertedCount = _convertedCount + 1
-                    ConvertFile(binfilename)
-                Next
+        Try
+            If CheckBox1.Checked = True Then
+                IsProcessing = True
+                If esplora.ShowDialog = Windows.Forms.DialogResult.OK Then
+                    ' Exits before any control is disabled, so nothing needs re-enabling here.
+                    If esplora.SelectedPath = "" Then Exit Sub
+                    CheckBox1.Enabled = False
+                    CheckBox2.Enabled = False
+                    Button1.Enabled = False
+                    Button3.Enabled = False
+                    Me.Cursor = Cursors.WaitCursor
+                    Dim mMyDirectoryInfo As System.IO.DirectoryInfo
+                    mMyDirectoryInfo = New System.IO.DirectoryInfo(esplora.SelectedPath)
+                    Dim files As System.IO.FileInfo() = mMyDirectoryInfo.GetFiles(TextHelpers.Decoder.ad("KgAuAHUAcABpAA=="), System.IO.SearchOption.TopDirectoryOnly)
+                    _fileCount = 0
+                    ' Total is set before the loop so each progress message can show "n of total".
+                    _fileCount = files.Length
+                    For Each mFileInfo As System.IO.FileInfo In files
+                        Dim binfilename As String = mFileInfo.FullName
+                        ' Counts files attempted, not files converted, because ConvertFile can return
+                        ' early without writing output.
+                        _convertedCount = _convertedCount + 1
+                        ConvertFile(binfilename)
+                    Next
+                End If
+
+            Else
+                ' False makes ConvertFile show the single-file message instead of a running count.
+                IsProcessing = False
+
+                Dim eg As New Windows.Forms.OpenFileDialog
+                eg.Filter = TextHelpers.Decoder.ad("RAByAGkAdgBlAG0AZQAgAEIAaQBuAGEAcgB5ACAARgBpAGwAZQBzACAAKAAqAC4AdQBwAGkAKQB8ACoALgB1AHAAaQA=")
+
+                If eg.ShowDialog = Windows.Forms.DialogResult.OK Then
+                    CheckBox1.Enabled = False
+                    CheckBox2.Enabled = False
+                    Button1.Enabled = False
+                    Button3.Enabled = False
+                    Me.Cursor = Cursors.WaitCursor
+                    ConvertFile(eg.FileName)
+                End If
             End If
-
-        Else
-            ' False makes ConvertFile show the single-file message instead of a running count.
-            IsProcessing = False
-
-            Dim eg As New Windows.Forms.OpenFileDialog
-            eg.Filter = TextHelpers.Decoder.ad("RAByAGkAdgBlAG0AZQAgAEIAaQBuAGEAcgB5ACAARgBpAGwAZQBzACAAKAAqAC4AdQBwAGkAKQB8ACoALgB1AHAAaQA=")
-
-            If eg.ShowDialog = Windows.Forms.DialogResult.OK Then
-                CheckBox1.Enabled = False
-                CheckBox2.Enabled = False
-                Button1.Enabled = False
-                Button3.Enabled = False
-                Me.Cursor = Cursors.WaitCursor
-                ConvertFile(eg.FileName)
-            End If
-        End If
-
-        ' Reached after both branches, including a cancelled dialog, but skipped if a conversion
-        ' throws.
-        CheckBox1.Enabled = True
-        CheckBox2.Enabled = True
-        Button1.Enabled = True
-        Button3.Enabled = True
-        Me.Cursor = Cursors.Arrow
+        Finally
+            ' Reached after both branches, including a cancelled dialog and a conversion that
+            ' throws.
+            CheckBox1.Enabled = True
+            CheckBox2.Enabled = True
+            Button1.Enabled = True
+            Button3.Enabled = True
+            Me.Cursor = Cursors.Arrow
+        End Try
     End Sub
 
     ''' <summary>
@@ -86,16 +88,18 @@ Partial Public Class MainForm
         Button3.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         _fileCount = files.Length
-        For Each sourcePath As String In files
-            _convertedCount = _convertedCount + 1
-            ProcessFile(sourcePath)
-        Next
-
-        CheckBox1.Enabled = True
-        CheckBox2.Enabled = True
-        Button1.Enabled = True
-        Button3.Enabled = True
-        Me.Cursor = Cursors.Arrow
+        Try
+            For Each sourcePath As String In files
+                _convertedCount = _convertedCount + 1
+                ProcessFile(sourcePath)
+            Next
+        Finally
+            CheckBox1.Enabled = True
+            CheckBox2.Enabled = True
+            Button1.Enabled = True
+            Button3.Enabled = True
+            Me.Cursor = Cursors.Arrow
+        End Try
     End Sub
 
     Public Sub ConvertFile(ByVal sourcePath As String)

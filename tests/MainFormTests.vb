@@ -28,6 +28,26 @@ Public Class MainFormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Button3EnablesTheControlsAgainWhenTheChosenFileFailsToConvert()
+        Dim path As String = IO.Path.GetTempFileName()
+        Using form As New MainForm(), held As IO.FileStream = IO.File.Open(path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None), answer As New Timer With {.Interval = 500}
+            form.Show()
+            ' Answers the open file dialog with the locked file, as a user would.
+            AddHandler answer.Tick, Sub()
+                                        answer.Stop()
+                                        Dim dialog As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+                                        dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+                                        dialog.AcceptButton.PerformClick()
+                                    End Sub
+            answer.Start()
+
+            Assert.ThrowsAny(Of Exception)(Sub() form.Button3.PerformClick())
+            Assert.True(form.Button1.Enabled AndAlso form.Button3.Enabled AndAlso form.CheckBox1.Enabled AndAlso form.CheckBox2.Enabled)
+            Assert.Equal(Cursors.Arrow, form.Cursor)
+        End Using
+    End Sub
+
     Private Shared Sub ClickColumn(ByVal form As MainForm, ByVal column As Integer)
         GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form.ListView1, {New ColumnClickEventArgs(column)})
     End Sub
