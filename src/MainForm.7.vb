@@ -132,7 +132,7 @@ Partial Public Class MainForm
 
             Select Case length
                 Case Is < 6
-                    result = TextHelpers.Decoder.Decode("LQAwACwA") + StrDup(5 - length, TextHelpers.Decoder.Decode("MAA=")) + value.Remove(0, 1)
+                    result = TextHelpers.Decoder.Decode("LQAwACwA") + StrDup(6 - length, TextHelpers.Decoder.Decode("MAA=")) + value.Remove(0, 1)
                 Case 6
                     result = value.Insert(1, TextHelpers.Decoder.Decode("MAAsAA=="))
                 Case Is > 6
