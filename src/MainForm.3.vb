@@ -35,10 +35,10 @@ Partial Public Class MainForm
                     Loop Until skipped = headerlen + 10
                     headerlen = .ReadByte()
                     skipped = 0
-                    Do
+                    Do Until skipped = headerlen
                         .ReadByte()
                         skipped = skipped + 1
-                    Loop Until skipped = headerlen
+                    Loop
 
                     Dim bytelen As Integer
                     Do
