@@ -38,52 +38,57 @@ Partial Public Class MainForm
 
         _writer = New BinaryWriter(File.Open(fileName, FileMode.Create))
 
-        ' The length byte counts two bytes per character plus a two-byte terminator, e.g. 5
-        ' characters give 12. It only fits a byte for up to 126 characters.
-        _writer.Write(CByte(_outputName.Length * 2 + 2))
+        Try
+            ' The length byte counts two bytes per character plus a two-byte terminator, e.g. 5
+            ' characters give 12. It only fits a byte for up to 126 characters.
+            _writer.Write(CByte(_outputName.Length * 2 + 2))
 
-        For x = 1 To _outputName.Length
-            Dim ch As String = Mid(_outputName, x, 1)
-            _writer.Write(CByte(AscW(ch)))
+            For x = 1 To _outputName.Length
+                Dim ch As String = Mid(_outputName, x, 1)
+                _writer.Write(CByte(AscW(ch)))
+                _writer.Write(CByte(0))
+            Next
+
+            ' Header
             _writer.Write(CByte(0))
-        Next
-
-        ' Header
-        _writer.Write(CByte(0))
-        _writer.Write(CByte(0))
-
-        _writer.Write(CByte(2))
-        _writer.Write(CByte(0))
-        _writer.Write(CByte(0))
-        _writer.Write(CByte(0))
-
-        _writer.Write(CByte(0))
-        _writer.Write(CByte(0))
-        _writer.Write(CByte(0))
-        _writer.Write(CByte(0))
-
-        _writer.Write(CByte(0))
-        _writer.Write(CByte(0))
-
-        _writer.Write(CByte(_basePath.Length * 2 + 2))
-
-        For x = 1 To _basePath.Length
-            Dim ch As String = Mid(_basePath, x, 1)
-            _writer.Write(CByte(AscW(ch)))
             _writer.Write(CByte(0))
-        Next
 
-        _writer.Write(CByte(0))
-        _writer.Write(CByte(0))
+            _writer.Write(CByte(2))
+            _writer.Write(CByte(0))
+            _writer.Write(CByte(0))
+            _writer.Write(CByte(0))
 
-        ' The writer is closed on both the success and the failure path.
-        If Not WriteNode2(txline) Then
+            _writer.Write(CByte(0))
+            _writer.Write(CByte(0))
+            _writer.Write(CByte(0))
+            _writer.Write(CByte(0))
+
+            _writer.Write(CByte(0))
+            _writer.Write(CByte(0))
+
+            _writer.Write(CByte(_basePath.Length * 2 + 2))
+
+            For x = 1 To _basePath.Length
+                Dim ch As String = Mid(_basePath, x, 1)
+                _writer.Write(CByte(AscW(ch)))
+                _writer.Write(CByte(0))
+            Next
+
+            _writer.Write(CByte(0))
+            _writer.Write(CByte(0))
+
+            ' The writer is closed on the success and the failure path, and on an exception below.
+            If Not WriteNode2(txline) Then
+                _writer.Close()
+                Return False
+            End If
+
             _writer.Close()
-            Return False
-        End If
-
-        _writer.Close()
-        Return True
+            Return True
+        Catch ex As Exception
+            _writer.Close()
+            Throw
+        End Try
 
     End Function
 
