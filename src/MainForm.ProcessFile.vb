@@ -4,8 +4,6 @@ Imports AppHost.Localization
 Partial Public Class MainForm
     Inherits Form
 
-#Region "OK"
-
     Private Sub InitializeLayout(ByVal sender As Object, ByVal e As EventArgs)
         Label1.Text = ""
         Label2.Text = ""
@@ -102,6 +100,5 @@ Partial Public Class MainForm
             End If
         End If
     End Sub
-#End Region
 
 End Class

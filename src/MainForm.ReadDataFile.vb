@@ -3,28 +3,23 @@ Imports System.IO
 Partial Public Class MainForm
     Inherits Form
 
-#Region "Variables"
-
-#End Region
-#Region "Sort GSV2 File Entries"
-
-    Private Function ReadDataFile(ByVal [as] As String) As Boolean
+    Private Function ReadDataFile(ByVal filePath As String) As Boolean
 
         If IsProcessing = False Then ListView1.Visible = False
 
-        Dim fi As New FileInfo([as])
+        Dim fi As New FileInfo(filePath)
         Dim len As Long = fi.Length
         LogEntries.Clear()
         ' FileShare.None keeps other processes from opening the file while it is read.
-        Dim fileStrm As System.IO.FileStream = System.IO.File.Open([as], FileMode.Open, FileAccess.Read, FileShare.None)
+        Dim fileStrm As System.IO.FileStream = System.IO.File.Open(filePath, FileMode.Open, FileAccess.Read, FileShare.None)
         Dim num As Integer = 0
-        Dim lc As New FileRecord
-        Dim cnt As Integer = 0
+        Dim record As New FileRecord
+        Dim blockCount As Integer = 0
         Dim prevbytelen As Integer = 0
-        Using creader As New System.IO.BinaryReader(fileStrm)
+        Using reader As New System.IO.BinaryReader(fileStrm)
             Try
 
-                With creader
+                With reader
                     ' The first length byte skips that many bytes plus 10. A second length
                     ' byte then skips its own count.
                     Dim headerlen As Integer = .ReadByte()
@@ -42,32 +37,32 @@ Partial Public Class MainForm
 
                     Dim bytelen As Integer
                     Do
-                        cnt += 1
+                        blockCount += 1
                         ' Lets the window repaint and handle input every 50 records during a
                         ' long read.
-                        If cnt Mod 50 = 0 Then Application.DoEvents()
-                        Dim tmp As Byte
-                        tmp = .ReadByte()
-                        Select Case tmp
+                        If blockCount Mod 50 = 0 Then Application.DoEvents()
+                        Dim tag As Byte
+                        tag = .ReadByte()
+                        Select Case tag
                             Case 1
-                                Dim somthing21bytes() As Byte
+                                Dim blockBytes() As Byte
                                 ' Tag 1 is followed by a fixed 20 bytes, which is 21 with the
                                 ' tag.
-                                somthing21bytes = .ReadBytes(20)
+                                blockBytes = .ReadBytes(20)
                                 _progress += 21
                                 prevbytelen += 21
                             Case 3
 
                                 num = num + 1
                                 Label2.Text = TextHelpers.Decoder.ad("aQBtAHAAbwByAHQAaQBuAGcAIABwAG8AaQBzADoAIAA=") & CStr(num) & TextHelpers.Decoder.ad("IABmAHIAbwBtADoAIAA=") & _lastSearch
-                                Dim gsvcomlen As Integer
+                                Dim rankValue As Integer
                                 Dim usedbytes As Integer
                                 Dim thedata As String
                                 usedbytes = 0
                                 thedata = ""
                                 bytelen = .ReadInt32
-                                gsvcomlen = .ReadInt32
-                                Dim gsvidint As Integer = .ReadInt32
+                                rankValue = .ReadInt32
+                                Dim extentValue As Integer = .ReadInt32
 
                                 ' The loop has no exit of its own. It ends when ReadByte
                                 ' passes the end of the stream and the exception is caught
@@ -83,18 +78,17 @@ Partial Public Class MainForm
                                     ' Indexing by num - 1 assumes the list held no items
                                     ' before this read.
                                     ListView1.Items(num - 1).SubItems.Add(thedata)
-                                    ListView1.Items(num - 1).SubItems.Add(BuildPaddedText(CStr(gsvidint)))
-                                    ListView1.Items(num - 1).SubItems.Add(BuildPaddedText(CStr(gsvcomlen)))
+                                    ListView1.Items(num - 1).SubItems.Add(BuildPaddedText(CStr(extentValue)))
+                                    ListView1.Items(num - 1).SubItems.Add(BuildPaddedText(CStr(rankValue)))
                                 End If
 
                                 ' Drops the final character before the record is stored. The
                                 ' list above still shows the full text.
-                                Dim trimmed As String = Mid(thedata, 1, thedata.Length - 1)
-                                thedata = trimmed
-                                lc.Text = thedata
-                                lc.Extent = gsvidint
-                                lc.Rank = gsvcomlen
-                                LogEntries.Add(lc)
+                                thedata = Mid(thedata, 1, thedata.Length - 1)
+                                record.Text = thedata
+                                record.Extent = extentValue
+                                record.Rank = rankValue
+                                LogEntries.Add(record)
 
                                 prevbytelen = prevbytelen + (14 + thedata.Length)
                                 _progress = _progress + (14 + thedata.Length)
@@ -124,7 +118,5 @@ Partial Public Class MainForm
         End If
         Return True
     End Function
-
-#End Region
 
 End Class
