@@ -13,16 +13,16 @@ Partial Public Class MainForm
             ListView1.Visible = False
         End If
 
-        Dim r As Long
-        Dim tr As Integer = 0
+        Dim fileLength As Long
+        Dim pointCount As Integer = 0
         Dim record As New FileRecord
 
-        Dim z As Integer = 0
+        Dim blockCount As Integer = 0
         Dim blockLength As Integer
         Dim I2 As Integer
 
         Dim info As New System.IO.FileInfo(fileName)
-        r = info.Length
+        fileLength = info.Length
 
         I2 = 0
         HasLoadedFile = True
@@ -40,11 +40,11 @@ Partial Public Class MainForm
                 ' empty Catch below absorbs that.
                 Do
 
-                    z = z + 1
+                    blockCount = blockCount + 1
 
                     ' Pumping messages every tenth block keeps the form responsive during long
                     ' files.
-                    If z Mod 10 = 0 Then
+                    If blockCount Mod 10 = 0 Then
                         Application.DoEvents()
                     End If
 
@@ -52,14 +52,14 @@ Partial Public Class MainForm
 
                         Case 1
                             ' A type 1 block is a fixed 21 bytes: the tag byte plus 20 data bytes.
-                            Dim I As Byte() = reader.ReadBytes(20)
+                            Dim blockBytes As Byte() = reader.ReadBytes(20)
                             _progress = _progress + 21
                             I2 = I2 + 21
 
                         Case 2
-                            tr = tr + 1
+                            pointCount = pointCount + 1
 
-                            Label2.Text = TextHelpers.Decoder.ad("aQBtAHAAbwByAHQAaQBuAGcAIABwAG8AaQBzADoAIAA=") & tr & TextHelpers.Decoder.ad("IABmAHIAbwBtADoAIAA=") & ReportTitle
+                            Label2.Text = TextHelpers.Decoder.ad("aQBtAHAAbwByAHQAaQBuAGcAIABwAG8AaQBzADoAIAA=") & pointCount & TextHelpers.Decoder.ad("IABmAHIAbwBtADoAIAA=") & ReportTitle
 
                             ' The length counts 14 bytes of overhead (tag 1, length 4, rank 4,
                             ' extent 4, terminator 1), so a length of 19 leaves 5 text bytes.
@@ -68,33 +68,29 @@ Partial Public Class MainForm
                             Dim extentValue As Integer = reader.ReadInt32()
 
                             Dim str As String = ""
-                            Dim y As Integer = 0
+                            Dim byteIndex As Integer = 0
 
-                            Do While y < blockLength - 14
+                            Do While byteIndex < blockLength - 14
 
-                                Dim o As Byte = reader.ReadByte()
                                 ' Each byte becomes one char with code 0 to 255.
-                                Dim h As Char = ChrW(o)
+                                str = str & ChrW(reader.ReadByte())
 
-                                str = str & h
-
-                                y = y + 1
+                                byteIndex = byteIndex + 1
 
                             Loop
 
                             If IsProcessing = False Then
 
-                                ListView1.Items.Add(CStr(tr))
-                                ' Rows are addressed as tr - 1, which assumes the list held no
-                                ' rows when loading began.
-                                ListView1.Items(tr - 1).SubItems.Add(str)
-                                ListView1.Items(tr - 1).SubItems.Add(BuildPaddedText(CStr(extentValue)))
-                                ListView1.Items(tr - 1).SubItems.Add(BuildPaddedText(CStr(rankValue)))
+                                ListView1.Items.Add(CStr(pointCount))
+                                ' Rows are addressed as pointCount - 1, which assumes the list held
+                                ' no rows when loading began.
+                                ListView1.Items(pointCount - 1).SubItems.Add(str)
+                                ListView1.Items(pointCount - 1).SubItems.Add(BuildPaddedText(CStr(extentValue)))
+                                ListView1.Items(pointCount - 1).SubItems.Add(BuildPaddedText(CStr(rankValue)))
 
                             End If
 
-                            Dim nameText As String = str
-                            str = str & nameText
+                            str = str & str
 
                             ' Skips the terminator byte that follows the text.
                             reader.ReadBytes(1)
@@ -119,18 +115,15 @@ Partial Public Class MainForm
                             Dim extentValue As Integer = reader.ReadInt32()
 
                             Dim str As String = ""
-                            Dim y As Integer = 0
+                            Dim byteIndex As Integer = 0
 
                             ' Here the length minus 13 also takes in the terminator byte, which
                             ' the split below removes.
-                            Do While y < blockLength - 13
+                            Do While byteIndex < blockLength - 13
 
-                                Dim o As Byte = reader.ReadByte()
-                                Dim h As Char = ChrW(o)
+                                str = str & ChrW(reader.ReadByte())
 
-                                str = str & h
-
-                                y = y + 1
+                                byteIndex = byteIndex + 1
 
                             Loop
 
@@ -178,7 +171,7 @@ Partial Public Class MainForm
 
         If IsProcessing = False Then
 
-            Label2.Text = TextHelpers.Decoder.ad("VABvAHQAYQBsACAAaQBtAHAAbwByAHQAZQBkACAAcABvAGkAcwA6ACAA") & tr
+            Label2.Text = TextHelpers.Decoder.ad("VABvAHQAYQBsACAAaQBtAHAAbwByAHQAZQBkACAAcABvAGkAcwA6ACAA") & pointCount
 
         Else
 
@@ -199,11 +192,11 @@ Partial Public Class MainForm
 
         ' Starting values are inverted so the first record sets both ends; with no records they
         ' stay inverted.
-        Dim cimin As Integer = 18000000
-        Dim cimax As Integer = -18000000
+        Dim minX As Integer = 18000000
+        Dim maxX As Integer = -18000000
 
-        Dim rmin As Integer = 9000000
-        Dim rmax As Integer = -9000000
+        Dim minY As Integer = 9000000
+        Dim maxY As Integer = -9000000
 
         Dim headers As New System.Collections.ArrayList()
         Dim header As New BlockHeader()
@@ -214,31 +207,29 @@ Partial Public Class MainForm
 
             header.Start = CType(LogEntries.Item(index), FileRecord).Rank
 
-            If header.Start < cimin Then
-                cimin = header.Start
+            If header.Start < minX Then
+                minX = header.Start
             End If
 
-            If header.Start > cimax Then
-                cimax = header.Start
+            If header.Start > maxX Then
+                maxX = header.Start
             End If
 
             header.[End] = CType(LogEntries.Item(index), FileRecord).Extent
 
-            If header.[End] < rmin Then
-                rmin = header.[End]
+            If header.[End] < minY Then
+                minY = header.[End]
             End If
 
-            If header.[End] > rmax Then
-                rmax = header.[End]
+            If header.[End] > maxY Then
+                maxY = header.[End]
             End If
 
             headers.Add(header)
 
         Next index
 
-        Dim root As New LayoutNode()
-
-        root = PartitionRange(headers, cimin, cimax, rmin, rmax)
+        Dim root As LayoutNode = PartitionRange(headers, minX, maxX, minY, maxY)
 
         ' FileMode.Create replaces any existing file.
         Dim fs As System.IO.FileStream = IO.File.Open(fileName, IO.FileMode.Create)
@@ -280,7 +271,7 @@ Partial Public Class MainForm
 
         End If
 
-        If node.LeftItems Is Nothing AndAlso node.LeftItems Is Nothing Then
+        If node.LeftItems Is Nothing AndAlso node.RightItems Is Nothing Then
 
             For index As Integer = 0 To node.Items.Count - 1
 
