@@ -52,10 +52,10 @@ Partial Public Class MainForm
         Dim leftNode As LayoutNode = Nothing
         Dim rightNode As LayoutNode = Nothing
 
-        ' Splits along whichever span is wider: the index span or the bound span.
+        ' Splits along whichever span is wider: the rank span or the extent span.
         If lastIndex - firstIndex > upperBound - lowerBound Then
 
-            ShellSortByWeight(items, 0, count - 1)
+            ShellSortByRank(items, 0, count - 1)
 
             For i As Integer = 0 To count - 1
                 ' The first half takes indices 0 through Int(count / 2), so 20 items split as
@@ -73,7 +73,7 @@ Partial Public Class MainForm
 
         Else
 
-            ShellSortByRank(items, 0, count - 1)
+            ShellSortByExtent(items, 0, count - 1)
 
             For i As Integer = 0 To count - 1
                 If i <= Int(count / 2) Then

@@ -92,7 +92,7 @@ Partial Public Class MainForm
 
     End Function
 
-    Private Sub ShellSortByWeight(ByRef list As ArrayList, ByVal x As Integer, ByVal n As Integer)
+    Private Sub ShellSortByRank(ByRef list As ArrayList, ByVal x As Integer, ByVal n As Integer)
         Dim store2 As Object
         Dim dpp As Integer = list.Count
         Dim num4 As Integer = CInt(dpp / 2)
@@ -120,7 +120,7 @@ Partial Public Class MainForm
         Loop
     End Sub
 
-    Private Sub ShellSortByRank(ByRef list As ArrayList, ByVal x As Integer, ByVal n As Integer)
+    Private Sub ShellSortByExtent(ByRef list As ArrayList, ByVal x As Integer, ByVal n As Integer)
         Dim store2 As Object
         Dim dpp As Integer = list.Count
         Dim num4 As Integer = CInt(dpp / 2)
