@@ -77,7 +77,7 @@ Partial Public Class MainForm
         AddHandler Me.Shown, AddressOf Me.OnFormShown
         AddHandler Me.Button1.Click, AddressOf Me.ProcessSelectedFiles
         AddHandler Me.Button3.Click, AddressOf Me.ProcessSelectedRecords
-        AddHandler Me.CheckBox1.CheckedChanged, AddressOf Me.OnAutoRefreshChanged
+        AddHandler Me.CheckBox1.CheckedChanged, AddressOf Me.OnFolderModeChanged
         AddHandler Me.ListView1.ColumnClick, AddressOf Me.OnColumnClick
         Me.ResumeLayout(False)
     End Sub

@@ -113,7 +113,7 @@ Partial Public Class MainForm
         ListView1.ListViewItemSorter = New ColumnSorter(e.Column, _lastSortOrder)
     End Sub
 
-    Private Sub OnAutoRefreshChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnFolderModeChanged(ByVal sender As Object, ByVal e As EventArgs)
         IsProcessing = CheckBox1.Checked
     End Sub
 

@@ -103,7 +103,7 @@ Partial Public Class MainForm
     End Sub
 
     Public Sub ConvertFile(ByVal sourcePath As String)
-        Dim TYPEFILE As System.IO.FileInfo
+        Dim sourceInfo As System.IO.FileInfo
         Dim tempFile As String
         Dim outputPath As String
         Dim existingFile As System.IO.FileInfo
@@ -121,12 +121,12 @@ Partial Public Class MainForm
         _basePath = _basePath & TextHelpers.Decoder.ad("LgBiAG0AcAA=")
         ' Length is index + 1, so the trailing separator is kept.
         StatusSuffix = Mid(sourcePath, 1, sourcePath.LastIndexOf(TextHelpers.Decoder.ad("XAA=")) + 1)
-        TYPEFILE = New FileInfo(sourcePath)
+        sourceInfo = New FileInfo(sourcePath)
         ' Only a read-only source with this exact extension, compared in lowercase, is made
         ' writable.
-        If (TYPEFILE.Attributes And FileAttributes.ReadOnly) = FileAttributes.ReadOnly Then
+        If (sourceInfo.Attributes And FileAttributes.ReadOnly) = FileAttributes.ReadOnly Then
             If Path.GetExtension(sourcePath).ToLower = TextHelpers.Decoder.ad("LgBvAHYAMgA=") Then
-                TYPEFILE.Attributes = FileAttributes.Normal
+                sourceInfo.Attributes = FileAttributes.Normal
             End If
         End If
 
