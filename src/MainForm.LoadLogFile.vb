@@ -93,8 +93,6 @@ Partial Public Class MainForm
                 End If
             Loop
         Catch ex As Exception
-            Dim errorCode As Integer
-            errorCode = 0
         Finally
             If reader IsNot Nothing Then
                 reader.Dispose()

@@ -175,20 +175,18 @@ Partial Public Class MainForm
                 Dim header As BlockHeader = CType(node.Items(i), BlockHeader)
                 Dim record As FileRecord = CType(LogEntries(header.Index), FileRecord)
 
-                Dim lenz As Integer = record.Text.Length
+                Dim textLength As Integer = record.Text.Length
                 ' The record length is the full text length plus 14, e.g. 10 characters give 24.
-                _writer.Write(CInt(lenz + 14))
+                _writer.Write(textLength + 14)
                 _writer.Write(CInt(header.Start))
                 _writer.Write(CInt(header.[End]))
 
-                Dim xlen As Integer = record.Text.Length
-
                 ' Only the first floor(length / 2) characters are written, e.g. 7 give 3.
-                Dim Inx As Double = Int(xlen / 2)
+                Dim halfLength As Double = Int(textLength / 2)
 
-                Dim IntN As Integer = CInt(Inx - 1)
+                Dim lastCharIndex As Integer = CInt(halfLength - 1)
 
-                For ix = 0 To IntN
+                For ix = 0 To lastCharIndex
 
                     Dim Char1 As Char = record.Text.Chars(ix)
 
